@@ -556,6 +556,16 @@ Partial Public Class MainForm
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Etichetta della tacca alla riga xIndex della vista corrente: data e ora su due righe.
+    ''' </summary>
+    Private Function FormatTickLabel(xIndex As Double) As String
+        Dim index As Integer = CInt(xIndex)
+        If currentViewData Is Nothing OrElse index < 0 OrElse index >= currentViewData.Rows.Count Then Return ""
+        Dim timestamp As DateTime = DateTime.Parse(currentViewData.Rows(index)("timestamp").ToString())
+        Return timestamp.ToString("dd/MM/yyyy") & vbCrLf & timestamp.ToString("HH:mm:ss")
+    End Function
+
 
     Private Sub UpdateGraphTitle(timestamps As List(Of DateTime))
         If customGraph Is Nothing Then Return

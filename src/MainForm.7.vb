@@ -44,7 +44,7 @@ Partial Public Class MainForm
         comboLiveFileSelector.Items.Clear()
 
         For Each p In liveFilteredFiles
-            comboLiveFileSelector.Items.Add(IO.Path.GetFileName(p))
+            comboLiveFileSelector.Items.Add(Path.GetFileName(p))
         Next
 
         ' The handler is re-attached afterwards even if it was not attached before. Keep the
@@ -155,7 +155,7 @@ Partial Public Class MainForm
     Private Sub LoadLiveFileByPath(filePath As String)
         If Not Me.isLiveMode OrElse String.IsNullOrEmpty(filePath) Then Return
 
-        Dim fileName As String = IO.Path.GetFileName(filePath)
+        Dim fileName As String = Path.GetFileName(filePath)
 
         ' Aggiorna il percorso corrente
         Me.currentLiveFilePath = filePath
@@ -323,7 +323,7 @@ Partial Public Class MainForm
             row("umid_set") = SafeParseDoubleForLive(fields(6))
             row("arresto") = SafeParseDoubleForLive(fields(7))
             row("marcia") = SafeParseDoubleForLive(fields(8))
-            row("filename") = IO.Path.GetFileName(filename)
+            row("filename") = Path.GetFileName(filename)
 
             Return row
 

@@ -9,7 +9,7 @@ Partial Public Class MainForm
 
     Private dbManager As DatabaseManager
     Private configManager As ConfigManager
-    Private licenseManager As LicenseManager
+    Private licenseManager As Classes.LicenseManager
     Private csvImporter As CsvImporter
     Private currentViewData As DataTable
     Private originalViewData As DataTable
@@ -63,7 +63,7 @@ Partial Public Class MainForm
         Try
             dbManager = New DatabaseManager()
             configManager = New ConfigManager()
-            licenseManager = New LicenseManager()
+            licenseManager = New Classes.LicenseManager()
             csvImporter = New CsvImporter()
             ' The table is created before any code that reads or imports data runs.
             dbManager.CreateTable()

@@ -238,10 +238,10 @@ Partial Public Class MainForm
 
         Try
             ' Usa CP1252 encoding come richiesto
-            Dim encoding As System.Text.Encoding = System.Text.Encoding.GetEncoding("cp1252")
+            Dim encoding As System.Text.Encoding = System.Text.Encoding.UTF8
 
             Try
-                encoding = System.Text.Encoding.GetEncoding("cp1252")
+                encoding = CsvImporter.ResolveEncoding("cp1252")
             Catch
                 encoding = System.Text.Encoding.UTF8
             End Try

@@ -14,10 +14,10 @@ Public Class PathHelper
     ''' Prova più metodi in sequenza fino a trovare una directory valida
     ''' </summary>
     Public Shared Function GetApplicationDirectory() As String
-        ' Metodo 1: l'assembly di avvio (sotto Mono il processo è il runtime mono, non ScadaViewer.exe)
+        ' Metodo 1: ScadaViewer.exe stesso (sotto Mono il processo è il runtime mono)
         ' Per config.xml vogliamo SEMPRE la directory dell'exe originale (per trasportabilità)
         Try
-            Dim processPath As String = Assembly.GetEntryAssembly()?.Location
+            Dim processPath As String = GetType(PathHelper).Assembly.Location
             If Not String.IsNullOrEmpty(processPath) AndAlso File.Exists(processPath) Then
                 Dim processDir As String = Path.GetDirectoryName(processPath)
                 If Not String.IsNullOrEmpty(processDir) AndAlso Directory.Exists(processDir) Then

@@ -25,7 +25,22 @@ Public Class PdfFontResolver
     End Function
 
     Public Function GetFont(faceName As String) As Byte() Implements IFontResolver.GetFont
-        ' Ritorna Nothing per indicare che non abbiamo dati di font da fornire
+        ' Ritorna i byte della font scelta da ResolveTypeface tra quelle installate: il file
+        ' Windows o il suo gemello metrico Liberation (pacchetto Debian fonts-liberation)
+        Dim candidates As String()
+        Select Case faceName
+            Case "Times New Roman" : candidates = {"times.ttf", "LiberationSerif-Regular.ttf"}
+            Case "Courier New" : candidates = {"cour.ttf", "LiberationMono-Regular.ttf"}
+            Case Else : candidates = {"arial.ttf", "LiberationSans-Regular.ttf"}
+        End Select
+
+        For Each folder In {Environment.GetFolderPath(Environment.SpecialFolder.Fonts), "/usr/share/fonts"}
+            If String.IsNullOrEmpty(folder) OrElse Not IO.Directory.Exists(folder) Then Continue For
+            For Each candidate In candidates
+                Dim found = IO.Directory.GetFiles(folder, candidate, IO.SearchOption.AllDirectories)
+                If found.Length > 0 Then Return IO.File.ReadAllBytes(found(0))
+            Next
+        Next
         Return Nothing
     End Function
 

@@ -120,7 +120,8 @@ Namespace Classes
                 Using client As New System.Net.Http.HttpClient()
                     ' Caps the wait so a slow server only delays the check by ten seconds.
                     client.Timeout = TimeSpan.FromSeconds(10)
-                    Dim response = Await client.GetAsync(UPDATE_CHECK_URL)
+                    ' SCADAVIEWER_UPDATE_URL, se impostata, sostituisce l'indirizzo fisso (server di prova locale).
+                    Dim response = Await client.GetAsync(If(Environment.GetEnvironmentVariable("SCADAVIEWER_UPDATE_URL"), UPDATE_CHECK_URL))
                     response.EnsureSuccessStatusCode()
                     Dim jsonString = Await response.Content.ReadAsStringAsync()
                     Dim obj = Newtonsoft.Json.Linq.JObject.Parse(jsonString)

@@ -6,13 +6,8 @@ Public Class LanguageTests
     ''' Ogni chiave chiesta con GetString nei sorgenti, con il numero di argomenti delle sue chiamate.
     ''' </summary>
     Private Shared Function KeysAskedByTheCode() As Dictionary(Of String, Integer)
-        Dim folder = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not Directory.Exists(Path.Combine(folder.FullName, "src", "Classes"))
-            folder = folder.Parent
-        End While
-
         Dim keys As New Dictionary(Of String, Integer)
-        For Each file In Directory.GetFiles(Path.Combine(folder.FullName, "src"), "*.vb", SearchOption.AllDirectories)
+        For Each file In Directory.GetFiles(Path.Combine(RepositoryRoot(), "src"), "*.vb", SearchOption.AllDirectories)
             Dim text = IO.File.ReadAllText(file)
             For Each m As Match In Regex.Matches(text, "GetString\(""([^""]+)""")
                 Dim args = 0, depth = 0, inString = False, i = m.Index + m.Length

@@ -34,6 +34,15 @@ Public Module TestSupport
         Return db
     End Function
 
+    ''' <summary>La cartella del repository, quella che contiene src/ e stubs/.</summary>
+    Public Function RepositoryRoot() As String
+        Dim folder = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        While Not Directory.Exists(Path.Combine(folder.FullName, "src", "Classes"))
+            folder = folder.Parent
+        End While
+        Return folder.FullName
+    End Function
+
     Public Function CallPrivate(target As Object, name As String, ParamArray args As Object()) As Object
         Return target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, args)
     End Function

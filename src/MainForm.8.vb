@@ -45,15 +45,16 @@ Partial Public Class MainForm
                                    ' applied before the initial data loads.
                                    ProcessStartupCabinaParameter()
                                    LoadInitialData()
-                               End Sub))
 
-        ' Verifica aggiornamenti in background su thread separato
-        Task.Run(Async Function()
-                     ' This is not awaited. The check runs on a pool thread while the UI stays
-                     ' responsive, and its errors are handled inside
-                     ' CheckForUpdatesAtStartupAsync.
-                     Await CheckForUpdatesAtStartupAsync()
-                 End Function)
+                                   ' Verifica aggiornamenti in background su thread separato,
+                                   ' dopo LoadInitialData, che altrimenti riscrive la barra di stato
+                                   Task.Run(Async Function()
+                                                ' This is not awaited. The check runs on a pool thread while the UI stays
+                                                ' responsive, and its errors are handled inside
+                                                ' CheckForUpdatesAtStartupAsync.
+                                                Await CheckForUpdatesAtStartupAsync()
+                                            End Function)
+                               End Sub))
     End Sub
 
 #End Region

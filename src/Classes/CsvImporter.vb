@@ -128,9 +128,8 @@ Public Class CsvImporter
     ''' </summary>
     Public Shared Function ResolveEncoding(encodingName As String) As Encoding
         Select Case If(encodingName, "").Trim().ToLowerInvariant()
-            Case "cp1252", "windows-1252" : Return Encoding.GetEncoding(1252)
-            Case "latin1", "iso-8859-1" : Return Encoding.GetEncoding(28591)
-            Case "" : Return Encoding.UTF8
+            Case "cp1252" : Return Encoding.GetEncoding(1252)
+            Case "latin1" : Return Encoding.GetEncoding(28591)
             Case Else : Return Encoding.GetEncoding(encodingName)
         End Select
     End Function

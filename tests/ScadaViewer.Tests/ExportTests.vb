@@ -17,7 +17,6 @@ Public Class ExportTests
     <Fact>
     Public Sub PdfExportWritesTitleAndGraphImage()
         Dim pdfPath = Path.Combine(NewFolder(), "grafico.pdf")
-        Console.WriteLine("PDF: " & pdfPath)
         Using form = FormWithPlottedDay()
             CallPrivate(form, "ExportGraphToPdf", pdfPath)
         End Using

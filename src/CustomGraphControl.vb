@@ -506,11 +506,12 @@ Public Class CustomGraphControl
     Private Sub DrawTitle(g As Graphics, plotArea As Rectangle)
         Using textBrush As New SolidBrush(textColor)
             Dim titleRect As New RectangleF(plotArea.Left, 10, plotArea.Width, 30)
-            Dim sf As New StringFormat With {
+            Using sf As New StringFormat With {
                 .Alignment = StringAlignment.Center,
                 .LineAlignment = StringAlignment.Center
             }
-            g.DrawString(graphTitle, titleFont, textBrush, titleRect, sf)
+                g.DrawString(graphTitle, titleFont, textBrush, titleRect, sf)
+            End Using
         End Using
     End Sub
 

@@ -11,13 +11,15 @@ Public Class ExtraFunctionsForm
     Public Property PrintOutputMode As String = "PDF"
     Public Property ArchiveLabelDatabase As String = "Archivio Prima Versione"
     Public Property ArchiveLabelLive As String = "Modalità Live"
+    ' The logger state when the dialog opened, restored by Cancel.
+    Private ReadOnly logsEnabledAtOpen As Boolean = DebugLogger.Enabled
 
     Public Sub New()
         InitializeComponent()
         dbManager = New DatabaseManager()
 
         ' VB runs the property initializers before this body, so the combo always starts at
-        ' "cp1252". A caller that sets CurrentEncoding after construction does not move the combo.
+        ' "cp1252". A caller that sets CurrentEncoding after construction moves it in Load.
         comboEncoding.SelectedItem = CurrentEncoding
         If comboEncoding.SelectedIndex = -1 Then
             ' A value missing from the list falls back to the first entry, "utf-8".
@@ -104,6 +106,7 @@ Public Class ExtraFunctionsForm
             If Not String.IsNullOrEmpty(cfg.Language) Then lang = cfg.Language
         End If
         comboLanguage.SelectedIndex = LanguageCodeToIndex(lang)
+        comboEncoding.SelectedItem = CurrentEncoding
 
         ' Carica le impostazioni specifiche dal config file
         If ConfigManager IsNot Nothing Then
@@ -268,8 +271,8 @@ Public Class ExtraFunctionsForm
     End Sub
 
     Private Sub BtnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
-        ' Allinea la checkbox allo stato del logger
-        chkEnableLogs.Checked = DebugLogger.Enabled
+        ' Riporta checkbox e logger allo stato di apertura (CheckedChanged li ha già cambiati)
+        chkEnableLogs.Checked = logsEnabledAtOpen
         Me.DialogResult = DialogResult.Cancel
         Me.Close()
     End Sub

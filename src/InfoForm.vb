@@ -28,7 +28,10 @@ Public Class InfoForm
             Dim resourceName = "ScadaViewer.Resources.Logo_SOLRENIA_Trasparente_V4_low.png"
             Using s = assembly.GetManifestResourceStream(resourceName)
                 If s IsNot Nothing Then
-                    pictureBoxLogo.Image = Image.FromStream(s)
+                    ' A copy, so the image does not depend on the stream that Using closes.
+                    Using logo = Image.FromStream(s)
+                        pictureBoxLogo.Image = New Bitmap(logo)
+                    End Using
                 End If
             End Using
         Catch ex As Exception

@@ -208,7 +208,8 @@ Partial Public Class MainForm
         For i As Integer = 0 To originalViewData.Rows.Count - 1
             Dim row As DataRow = originalViewData.Rows(i)
             Dim filenameValue As String = If(IsDBNull(row("filename")), "", row("filename").ToString())
-            If filenameValue = selectedFileName Then
+            ' Compared as the list shows the names: trimmed and ignoring case.
+            If String.Equals(filenameValue.Trim(), selectedFileName, StringComparison.OrdinalIgnoreCase) Then
                 filteredRows.Add(row)
             End If
         Next
@@ -670,9 +671,9 @@ Partial Public Class MainForm
                                             Dim printPageHandler As System.Drawing.Printing.PrintPageEventHandler =
                                                 Sub(sender As Object, printArgs As System.Drawing.Printing.PrintPageEventArgs)
                                                     Dim marginBounds As Rectangle = printArgs.MarginBounds
-                                                    Dim titleFont As New Font("Arial", 14, FontStyle.Bold)
-
-                                                    printArgs.Graphics.DrawString(titleText, titleFont, Brushes.Black, 20, 20)
+                                                    Using titleFont As New Font("Arial", 14, FontStyle.Bold)
+                                                        printArgs.Graphics.DrawString(titleText, titleFont, Brushes.Black, 20, 20)
+                                                    End Using
 
                                                     ' The image starts 90 units down from the page
                                                     ' origin, sized from the margin bounds minus 40 and

@@ -62,7 +62,8 @@ Partial Public Class MainForm
             config.LiveModeSettings = New LiveModeSettings()
         End If
         config.LiveModeSettings.IsLiveMode = isLiveMode
-        config.LiveModeSettings.LiveFolderPath = liveFolderPath
+        ' An empty path (live mode left or never entered) keeps the configured folder.
+        If Not String.IsNullOrEmpty(liveFolderPath) Then config.LiveModeSettings.LiveFolderPath = liveFolderPath
         ' The index is saved in both modes; -1 means no live file was selected.
         config.LiveModeSettings.LastLiveFileIndex = currentLiveFileIndex
         ' Only the file name is kept, not the full path; outside live mode it is saved as an empty

@@ -313,7 +313,7 @@ Partial Public Class MainForm
             If Not timestamp.HasValue Then Return Nothing
 
             ' This fixed format keeps timestamps sortable as plain strings.
-            row("timestamp") = timestamp.Value.ToString("yyyy-MM-dd HH:mm:ss")
+            row("timestamp") = timestamp.Value.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
 
             ' Cabina dal filename, poi TR, UR, TS, US, Arresto, Marcia
             row("cabina") = Me.csvImporter.GetCabinaFromLiveFilename(filename)  ' Cabina dal filename
@@ -337,9 +337,8 @@ Partial Public Class MainForm
         Try
             ' Prova diversi formati di data
             Dim dataRisultante As Date
-            ' With a null provider the current culture is used. In custom formats "/" stands for
-            ' that culture's date separator.
-            If Date.TryParseExact(dataStr, {"dd/MM/yyyy", "yyyy-MM-dd", "dd-MM-yyyy"}, Nothing, Globalization.DateTimeStyles.None, dataRisultante) Then
+            ' The invariant culture makes "/" a slash, whatever the machine's date separator.
+            If Date.TryParseExact(dataStr, {"dd/MM/yyyy", "yyyy-MM-dd", "dd-MM-yyyy"}, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dataRisultante) Then
                 ' Parse dell'ora
                 Dim oraParts = oraStr.Split(":"c)
                 If oraParts.Length >= 2 Then

@@ -80,26 +80,26 @@ Public Class DebugLogger
             ElseIf TypeOf value Is Boolean Then
                 jsonValue = If(CType(value, Boolean), "true", "false")
             ElseIf TypeOf value Is Integer OrElse TypeOf value Is Long OrElse TypeOf value Is Double OrElse TypeOf value Is Decimal OrElse TypeOf value Is Single Then
-                jsonValue = value.ToString()
+                jsonValue = Convert.ToString(value, Globalization.CultureInfo.InvariantCulture)
             ElseIf TypeOf value Is Dictionary(Of String, Object) Then
                 jsonValue = SerializeToJson(CType(value, Dictionary(Of String, Object)))
-            ElseIf TypeOf value Is IEnumerable(Of Object) Then
-                Dim list = CType(value, IEnumerable(Of Object))
+            ElseIf TypeOf value Is Collections.IEnumerable Then
+                Dim list = CType(value, Collections.IEnumerable)
                 Dim arrayItems = New List(Of String)
                 For Each item In list
                     If item Is Nothing Then
                         arrayItems.Add("null")
                     ElseIf TypeOf item Is String Then
                         Dim str = CType(item, String)
-                        str = str.Replace("\", "\\").Replace("""", "\""")
+                        str = str.Replace("\", "\\").Replace("""", "\""").Replace(vbCrLf, "\n").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t")
                         arrayItems.Add($"""{str}""")
                     ElseIf TypeOf item Is Boolean Then
                         arrayItems.Add(If(CType(item, Boolean), "true", "false"))
                     ElseIf TypeOf item Is Integer OrElse TypeOf item Is Long OrElse TypeOf item Is Double OrElse TypeOf item Is Decimal OrElse TypeOf item Is Single Then
-                        arrayItems.Add(item.ToString())
+                        arrayItems.Add(Convert.ToString(item, Globalization.CultureInfo.InvariantCulture))
                     Else
                         Dim str = item.ToString()
-                        str = str.Replace("\", "\\").Replace("""", "\""")
+                        str = str.Replace("\", "\\").Replace("""", "\""").Replace(vbCrLf, "\n").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t")
                         arrayItems.Add($"""{str}""")
                     End If
                 Next
@@ -107,7 +107,7 @@ Public Class DebugLogger
             Else
                 ' Fallback a stringa
                 Dim str = value.ToString()
-                str = str.Replace("\", "\\").Replace("""", "\""")
+                str = str.Replace("\", "\\").Replace("""", "\""").Replace(vbCrLf, "\n").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t")
                 jsonValue = $"""{str}"""
             End If
             

@@ -55,6 +55,21 @@ Public Class ArchiveTests
     End Sub
 
     <Fact>
+    Public Sub FileFilterTakesTheRowsOfEveryNameTheSelectorMerged()
+        Dim view As New DataTable()
+        view.Columns.Add("filename")
+        For Each name In {"CELLA1_a.csv", "CELLA1_a.csv ", "cella1_A.csv", "CELLA1_b.csv"}
+            view.Rows.Add(name)
+        Next
+        Using form = NewMainForm()
+            SetPrivate(form, "currentViewData", view)
+            CallPrivate(form, "PopulateFileSelector")
+            Combo(form, "_comboFileSelector").SelectedItem = "CELLA1_a.csv"
+            Assert.Equal(3, CType(GetPrivate(form, "currentViewData"), DataTable).Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OptimizeRebuildIndexAndClearDatabase()
         Dim db = EmptyDatabase()
         Dim folder = NewFolder()

@@ -3,6 +3,11 @@ Public Class ConfigAndLicenseTests
     <Fact>
     Public Sub SettingsSavedByMainFormComeBackOnNextLoad()
         File.Delete(PathHelper.GetApplicationDataPath("config.xml"))
+        ' La cartella Live scelta in Impostazioni; la finestra non è in modalità Live.
+        Dim manager As New ConfigManager()
+        Dim settings = manager.LoadConfig()
+        settings.LiveModeSettings = New LiveModeSettings() With {.LiveFolderPath = "/dati/live"}
+        manager.SaveConfig(settings)
         Using form = NewMainForm()
             form.Size = New Drawing.Size(1111, 777)
             SetPrivate(form, "isDarkMode", True)
@@ -13,6 +18,17 @@ Public Class ConfigAndLicenseTests
         Assert.Equal(1111, config.WindowGeometry.Width)
         Assert.Equal(777, config.WindowGeometry.Height)
         Assert.True(config.DarkMode)
+        Assert.Equal("/dati/live", config.LiveModeSettings.LiveFolderPath)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsDialogAppliesTheEncodingItWasOpenedWith()
+        Using dialog As New ExtraFunctionsForm()
+            dialog.CurrentEncoding = "latin1"
+            CallPrivate(dialog, "ExtraFunctionsForm_Load", dialog, EventArgs.Empty)
+            CallPrivate(dialog, "BtnApply_Click", Nothing, EventArgs.Empty)
+            Assert.Equal("latin1", dialog.CurrentEncoding)
+        End Using
     End Sub
 
     <Fact>

@@ -11,6 +11,17 @@ Public Class LiveModeTests
             Assert.Equal("2024-03-15 08:02:00", table.Rows(2)("timestamp"))
             Assert.Equal(21.5, CDbl(table.Rows(0)("temp_ril")))
             Assert.Equal("CELLA2_20240315_080000.csv", table.Rows(0)("filename"))
+
+            ' Su una macchina con un'altra cultura le date con la barra si leggono lo stesso.
+            Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ar-SA")
+            Try
+                table = CType(CallPrivate(form, "LoadCsvFileDirectly", file), DataTable)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+            End Try
+            Assert.Equal(3, table.Rows.Count)
+            Assert.Equal("2024-03-15 08:02:00", table.Rows(2)("timestamp"))
         End Using
     End Sub
 

@@ -114,7 +114,7 @@ Partial Class MainForm
         Me.panelRight.Controls.Add(Me.btnExtraFunctions)
         Me.panelRight.Controls.Add(Me.btnShowData)
         Me.panelRight.Dock = System.Windows.Forms.DockStyle.Right
-        Me.panelRight.Location = New System.Drawing.Point(1383, MAX_CACHE_SIZE)
+        Me.panelRight.Location = New System.Drawing.Point(1383, 50)
         Me.panelRight.MinimumSize = New System.Drawing.Size(250, 0)
         Me.panelRight.Name = "panelRight"
         Me.panelRight.Size = New System.Drawing.Size(250, 914)
@@ -126,7 +126,7 @@ Partial Class MainForm
         Me.groupBoxCabina.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.groupBoxCabina.Location = New System.Drawing.Point(12, 0)
         Me.groupBoxCabina.Name = "groupBoxCabina"
-        Me.groupBoxCabina.Size = New System.Drawing.Size(226, MAX_CACHE_SIZE)
+        Me.groupBoxCabina.Size = New System.Drawing.Size(226, 50)
         Me.groupBoxCabina.TabIndex = 0
         Me.groupBoxCabina.TabStop = False
         Me.groupBoxCabina.Text = "Selezione Cabina"
@@ -331,7 +331,7 @@ Partial Class MainForm
         Me.spinGapThreshold.Maximum = New Decimal(New Integer() {1440, 0, 0, 0})
         Me.spinGapThreshold.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
         Me.spinGapThreshold.Name = "spinGapThreshold"
-        Me.spinGapThreshold.Size = New System.Drawing.Size(MAX_CACHE_SIZE, 23)
+        Me.spinGapThreshold.Size = New System.Drawing.Size(50, 23)
         Me.spinGapThreshold.TabIndex = 15
         Me.spinGapThreshold.Value = New Decimal(New Integer() {5, 0, 0, 0})
         '
@@ -362,7 +362,7 @@ Partial Class MainForm
         Me.panelGuideFile.BackColor = System.Drawing.SystemColors.Control
         Me.panelGuideFile.Location = New System.Drawing.Point(142, 258)
         Me.panelGuideFile.Name = "panelGuideFile"
-        Me.panelGuideFile.Size = New System.Drawing.Size(MAX_CACHE_SIZE, 19)
+        Me.panelGuideFile.Size = New System.Drawing.Size(50, 19)
         Me.panelGuideFile.TabIndex = 18
         '
         'panelGuideGiorni
@@ -370,7 +370,7 @@ Partial Class MainForm
         Me.panelGuideGiorni.BackColor = System.Drawing.SystemColors.Control
         Me.panelGuideGiorni.Location = New System.Drawing.Point(142, 183)
         Me.panelGuideGiorni.Name = "panelGuideGiorni"
-        Me.panelGuideGiorni.Size = New System.Drawing.Size(MAX_CACHE_SIZE, 19)
+        Me.panelGuideGiorni.Size = New System.Drawing.Size(50, 19)
         Me.panelGuideGiorni.TabIndex = 19
         '
         'panelGuideOre
@@ -378,7 +378,7 @@ Partial Class MainForm
         Me.panelGuideOre.BackColor = System.Drawing.SystemColors.Control
         Me.panelGuideOre.Location = New System.Drawing.Point(142, 208)
         Me.panelGuideOre.Name = "panelGuideOre"
-        Me.panelGuideOre.Size = New System.Drawing.Size(MAX_CACHE_SIZE, 19)
+        Me.panelGuideOre.Size = New System.Drawing.Size(50, 19)
         Me.panelGuideOre.TabIndex = 20
         '
         'chkUmidRil
@@ -426,7 +426,7 @@ Partial Class MainForm
         Me.lblArrestoValue.Location = New System.Drawing.Point(120, 122)
         Me.lblArrestoValue.Name = "lblArrestoValue"
         Me.lblArrestoValue.Size = New System.Drawing.Size(12, 15)
-        Me.lblArrestoValue.TabIndex = MAX_CACHE_DAYS
+        Me.lblArrestoValue.TabIndex = 10
         Me.lblArrestoValue.Text = "-"
         '
         'lblUmidSetValue
@@ -695,12 +695,12 @@ Partial Class MainForm
         '
         Me.spinXTicks.Font = New System.Drawing.Font("Segoe UI", 9.0!)
         Me.spinXTicks.Location = New System.Drawing.Point(160, 46)
-        Me.spinXTicks.Maximum = New Decimal(New Integer() {MAX_CACHE_SIZE, 0, 0, 0})
+        Me.spinXTicks.Maximum = New Decimal(New Integer() {50, 0, 0, 0})
         Me.spinXTicks.Minimum = New Decimal(New Integer() {3, 0, 0, 0})
         Me.spinXTicks.Name = "spinXTicks"
         Me.spinXTicks.Size = New System.Drawing.Size(54, 23)
         Me.spinXTicks.TabIndex = 2
-        Me.spinXTicks.Value = New Decimal(New Integer() {MAX_CACHE_DAYS, 0, 0, 0})
+        Me.spinXTicks.Value = New Decimal(New Integer() {10, 0, 0, 0})
         '
         'btnPrint
         '
@@ -738,7 +738,7 @@ Partial Class MainForm
         Me.spinLineWidth.Font = New System.Drawing.Font("Segoe UI", 9.0!)
         Me.spinLineWidth.Increment = New Decimal(New Integer() {1, 0, 0, 65536})
         Me.spinLineWidth.Location = New System.Drawing.Point(160, 17)
-        Me.spinLineWidth.Maximum = New Decimal(New Integer() {MAX_CACHE_DAYS, 0, 0, 0})
+        Me.spinLineWidth.Maximum = New Decimal(New Integer() {10, 0, 0, 0})
         Me.spinLineWidth.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
         Me.spinLineWidth.Name = "spinLineWidth"
         Me.spinLineWidth.Size = New System.Drawing.Size(54, 23)
@@ -776,7 +776,7 @@ Partial Class MainForm
         Me.panelTop.Dock = System.Windows.Forms.DockStyle.Top
         Me.panelTop.Location = New System.Drawing.Point(0, 0)
         Me.panelTop.Name = "panelTop"
-        Me.panelTop.Size = New System.Drawing.Size(1633, MAX_CACHE_SIZE)
+        Me.panelTop.Size = New System.Drawing.Size(1633, 50)
         Me.panelTop.TabIndex = 1
         '
         'LabelVersioneArchivio

@@ -747,7 +747,7 @@ Partial Public Class MainForm
     Private Sub PanelGuideFile_Paint(sender As Object, e As PaintEventArgs)
         Dim panel As Panel = CType(sender, Panel)
         Dim g As Graphics = e.Graphics
-        Dim color As Color = If(isDarkMode, Color.FromArgb(150, 100, 200), Color.FromArgb(150, MAX_CACHE_SIZE, 200))
+        Dim color As Color = If(isDarkMode, Color.FromArgb(150, 100, 200), Color.FromArgb(150, 50, 200))
 
         Using pen As New Pen(color, 3.0F)
             ' File guides are shown dashed and slightly thicker.

@@ -747,7 +747,7 @@ Partial Public Class MainForm
         End If
         
         ' Limita l'estensione totale a 10 giorni
-        Dim maxIntervals As Double = 10.0
+        Dim maxIntervals As Double = MAX_CACHE_DAYS
         Dim totalIntervals As Double = windowSizePrev.TotalDays + windowSizeNext.TotalDays
         If totalIntervals > maxIntervals Then
             ' Scala proporzionalmente per rispettare il limite

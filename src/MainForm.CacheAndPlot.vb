@@ -40,10 +40,10 @@ Partial Public Class MainForm
         End If
 
         ' #region agent log
-        Dim logData3 = New Dictionary(Of String, Object)
-        logData3("selectedCabina") = If(String.IsNullOrEmpty(selectedCabina), "NULL", selectedCabina)
-        logData3("cachePreloadWorkerIsNothing") = (cachePreloadWorker Is Nothing)
-        DebugLogger.WriteLog("MainForm.vb:835", "StartCachePreload: checking cachePreloadWorker", logData3, "debug-session", "run1", "A")
+        Dim logData = New Dictionary(Of String, Object)
+        logData("selectedCabina") = If(String.IsNullOrEmpty(selectedCabina), "NULL", selectedCabina)
+        logData("cachePreloadWorkerIsNothing") = (cachePreloadWorker Is Nothing)
+        DebugLogger.WriteLog("MainForm.vb:835", "StartCachePreload: checking cachePreloadWorker", logData, "debug-session", "run1", "A")
         ' #endregion
 
         ' Se il worker è Nothing (inizializzazione fallita), esci immediatamente
@@ -181,10 +181,10 @@ Partial Public Class MainForm
             Dim alreadyInCache = False
 
             ' #region agent log
-            Dim logData4 = New Dictionary(Of String, Object)
-            logData4("cacheKey") = If(String.IsNullOrEmpty(cacheKey), "NULL", cacheKey)
-            logData4("invokeRequired") = Me.InvokeRequired
-            DebugLogger.WriteLog("MainForm.vb:969", "PreloadDataRange: checking cache", logData4, "debug-session", "run1", "B")
+            Dim logData = New Dictionary(Of String, Object)
+            logData("cacheKey") = If(String.IsNullOrEmpty(cacheKey), "NULL", cacheKey)
+            logData("invokeRequired") = Me.InvokeRequired
+            DebugLogger.WriteLog("MainForm.vb:969", "PreloadDataRange: checking cache", logData, "debug-session", "run1", "B")
             ' #endregion
 
             If Me.InvokeRequired Then
@@ -222,11 +222,11 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub AddToCache(cacheKey As String, data As DataTable)
         ' #region agent log
-        Dim logData5 = New Dictionary(Of String, Object)
-        logData5("cacheKey") = If(String.IsNullOrEmpty(cacheKey), "NULL", cacheKey)
-        logData5("dataRowsCount") = If(data Is Nothing, 0, data.Rows.Count)
-        logData5("currentCacheSize") = dataCache.Count
-        DebugLogger.WriteLog("MainForm.vb:1010", "AddToCache: entry", logData5, "debug-session", "run1", "B")
+        Dim entryLogData = New Dictionary(Of String, Object)
+        entryLogData("cacheKey") = If(String.IsNullOrEmpty(cacheKey), "NULL", cacheKey)
+        entryLogData("dataRowsCount") = If(data Is Nothing, 0, data.Rows.Count)
+        entryLogData("currentCacheSize") = dataCache.Count
+        DebugLogger.WriteLog("MainForm.vb:1010", "AddToCache: entry", entryLogData, "debug-session", "run1", "B")
         ' #endregion
 
         ' Gestisci limite cache
@@ -242,10 +242,10 @@ Partial Public Class MainForm
         cacheAccessOrder.Add(cacheKey)
 
         ' #region agent log
-        Dim logData6 = New Dictionary(Of String, Object)
-        logData6("cacheKey") = If(String.IsNullOrEmpty(cacheKey), "NULL", cacheKey)
-        logData6("newCacheSize") = dataCache.Count
-        DebugLogger.WriteLog("MainForm.vb:1032", "AddToCache: exit", logData6, "debug-session", "run1", "B")
+        Dim exitLogData = New Dictionary(Of String, Object)
+        exitLogData("cacheKey") = If(String.IsNullOrEmpty(cacheKey), "NULL", cacheKey)
+        exitLogData("newCacheSize") = dataCache.Count
+        DebugLogger.WriteLog("MainForm.vb:1032", "AddToCache: exit", exitLogData, "debug-session", "run1", "B")
         ' #endregion
     End Sub
 
@@ -344,10 +344,10 @@ Partial Public Class MainForm
         ' Verifica che ci siano almeno 2 record per generare la curva
         If currentViewData.Rows.Count < 2 Then
             ' #region agent log
-            Dim logDataF = New Dictionary(Of String, Object)
-            logDataF("rowsCount") = currentViewData.Rows.Count
-            logDataF("selectedCabina") = If(String.IsNullOrEmpty(selectedCabina), "NULL", selectedCabina)
-            DebugLogger.WriteLog("MainForm.vb:1099", "UpdatePlot: insufficient data", logDataF, "debug-session", "run1", "F")
+            Dim logData = New Dictionary(Of String, Object)
+            logData("rowsCount") = currentViewData.Rows.Count
+            logData("selectedCabina") = If(String.IsNullOrEmpty(selectedCabina), "NULL", selectedCabina)
+            DebugLogger.WriteLog("MainForm.vb:1099", "UpdatePlot: insufficient data", logData, "debug-session", "run1", "F")
             ' #endregion
 
             customGraph.Invalidate()
@@ -357,12 +357,12 @@ Partial Public Class MainForm
 
         ' 2. Prepara i dati per custom plot
         Dim dataPoints As New List(Of Double)
-        Dim ailTempTop As New List(Of Double)
-        Dim ailHumTop As New List(Of Double)
-        Dim ciblyTemp As New List(Of Double)
-        Dim ciblyHum As New List(Of Double)
-        Dim ciblyRPM As New List(Of Double)
-        Dim ciblyDisp As New List(Of Double)
+        Dim tempRilValues As New List(Of Double)
+        Dim umidRilValues As New List(Of Double)
+        Dim tempSetValues As New List(Of Double)
+        Dim umidSetValues As New List(Of Double)
+        Dim arrestoValues As New List(Of Double)
+        Dim marciaValues As New List(Of Double)
         Dim timestamps As New List(Of DateTime)
         Dim filenames As New List(Of String)
 
@@ -381,12 +381,12 @@ Partial Public Class MainForm
             filenames.Add(filename)
 
             ' Dati curve
-            ailTempTop.Add(If(IsDBNull(row("temp_ril")), Double.NaN, CDbl(row("temp_ril"))))
-            ailHumTop.Add(If(IsDBNull(row("umid_ril")), Double.NaN, CDbl(row("umid_ril"))))
-            ciblyTemp.Add(If(IsDBNull(row("temp_set")), Double.NaN, CDbl(row("temp_set"))))
-            ciblyHum.Add(If(IsDBNull(row("umid_set")), Double.NaN, CDbl(row("umid_set"))))
-            ciblyRPM.Add(If(IsDBNull(row("arresto")), Double.NaN, CDbl(row("arresto"))))
-            ciblyDisp.Add(If(IsDBNull(row("marcia")), Double.NaN, CDbl(row("marcia"))))
+            tempRilValues.Add(If(IsDBNull(row("temp_ril")), Double.NaN, CDbl(row("temp_ril"))))
+            umidRilValues.Add(If(IsDBNull(row("umid_ril")), Double.NaN, CDbl(row("umid_ril"))))
+            tempSetValues.Add(If(IsDBNull(row("temp_set")), Double.NaN, CDbl(row("temp_set"))))
+            umidSetValues.Add(If(IsDBNull(row("umid_set")), Double.NaN, CDbl(row("umid_set"))))
+            arrestoValues.Add(If(IsDBNull(row("arresto")), Double.NaN, CDbl(row("arresto"))))
+            marciaValues.Add(If(IsDBNull(row("marcia")), Double.NaN, CDbl(row("marcia"))))
         Next
 
         ' 3. Configura dimensione linea usando il valore dello spinner
@@ -407,24 +407,24 @@ Partial Public Class MainForm
 
         ' 5. Aggiungi curve - usa i checkbox per le curve visibili (per coerenza con Vista Dati)
         If chkTempRil.Checked Then
-            customGraph.AddCurve("Temp. Rilevata", dataPoints.ToArray(), ailTempTop.ToArray(), Color.Red, lineWidth, DashStyle.Solid)
+            customGraph.AddCurve("Temp. Rilevata", dataPoints.ToArray(), tempRilValues.ToArray(), Color.Red, lineWidth, DashStyle.Solid)
         End If
         If chkUmidRil.Checked Then
-            customGraph.AddCurve("Umidità Rilevata", dataPoints.ToArray(), ailHumTop.ToArray(), Color.DarkGoldenrod, lineWidth, DashStyle.Solid)
+            customGraph.AddCurve("Umidità Rilevata", dataPoints.ToArray(), umidRilValues.ToArray(), Color.DarkGoldenrod, lineWidth, DashStyle.Solid)
         End If
         If chkTempSet.Checked Then
-            customGraph.AddCurve("Temp. Set", dataPoints.ToArray(), ciblyTemp.ToArray(), Color.Blue, lineWidth, DashStyle.Solid)
+            customGraph.AddCurve("Temp. Set", dataPoints.ToArray(), tempSetValues.ToArray(), Color.Blue, lineWidth, DashStyle.Solid)
         End If
         If chkUmidSet.Checked Then
-            customGraph.AddCurve("Umidità Set", dataPoints.ToArray(), ciblyHum.ToArray(), Color.Cyan, lineWidth, DashStyle.Solid)
+            customGraph.AddCurve("Umidità Set", dataPoints.ToArray(), umidSetValues.ToArray(), Color.Cyan, lineWidth, DashStyle.Solid)
         End If
         If chkArresto.Checked Then
             ' Usa nero in modalità light, grigio chiaro in modalità dark
             Dim arrestoColor As Color = If(isDarkMode, Color.FromArgb(180, 180, 180), Color.Black)
-            customGraph.AddCurve("Arresto", dataPoints.ToArray(), ciblyRPM.ToArray(), arrestoColor, lineWidth, DashStyle.Solid)
+            customGraph.AddCurve("Arresto", dataPoints.ToArray(), arrestoValues.ToArray(), arrestoColor, lineWidth, DashStyle.Solid)
         End If
         If chkMarcia.Checked Then
-            customGraph.AddCurve("Marcia", dataPoints.ToArray(), ciblyDisp.ToArray(), Color.Magenta, lineWidth, DashStyle.Solid)
+            customGraph.AddCurve("Marcia", dataPoints.ToArray(), marciaValues.ToArray(), Color.Magenta, lineWidth, DashStyle.Solid)
         End If
 
         ' 6. Imposta assi

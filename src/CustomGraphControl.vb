@@ -718,8 +718,7 @@ Public Class CustomGraphControl
 
                 ' Draw the connected line
                 If screenPoints.Count >= 2 Then
-                    Dim pointsArray = screenPoints.ToArray()
-                    g.DrawLines(curvePen, pointsArray)
+                    g.DrawLines(curvePen, screenPoints.ToArray())
                 End If
             End Using
         Next
@@ -823,7 +822,6 @@ Public Class CustomGraphControl
                 ' Handle multiline labels
                 Dim lines = tick.Label.Split(New String() {vbCrLf}, StringSplitOptions.None)
                 Dim lineHeight As Single = axisFont.Height
-                Dim totalHeight = lines.Length * lineHeight
                 ' The tick mark runs 5 px below the axis, and label text starts 3 px below that.
                 Dim startY As Single = plotArea.Bottom + 8
 

@@ -203,20 +203,19 @@ Partial Public Class MainForm
         End If
 
         ' Filtra per filename
-        Dim selectedFileName As String = selectedFile
         Dim filteredRows As New List(Of DataRow)()
         For i As Integer = 0 To originalViewData.Rows.Count - 1
             Dim row As DataRow = originalViewData.Rows(i)
             Dim filenameValue As String = If(IsDBNull(row("filename")), "", row("filename").ToString())
             ' Compared as the list shows the names: trimmed and ignoring case.
-            If String.Equals(filenameValue.Trim(), selectedFileName, StringComparison.OrdinalIgnoreCase) Then
+            If String.Equals(filenameValue.Trim(), selectedFile, StringComparison.OrdinalIgnoreCase) Then
                 filteredRows.Add(row)
             End If
         Next
 
         ' With no match the current view is left as it is.
         If filteredRows.Count = 0 Then
-            MessageBox.Show(LanguageManager.GetString("Msg.NoRecordFound", selectedFileName), LanguageManager.GetString("Msg.Information"), MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(LanguageManager.GetString("Msg.NoRecordFound", selectedFile), LanguageManager.GetString("Msg.Information"), MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
         End If
 
@@ -229,7 +228,7 @@ Partial Public Class MainForm
         ' Aggiorna currentViewData e il grafico
         currentViewData = newDataTable
         UpdatePlot()
-        UpdateStatus($"Visualizzati {filteredRows.Count} record del file: {selectedFileName}")
+        UpdateStatus($"Visualizzati {filteredRows.Count} record del file: {selectedFile}")
     End Sub
 
     Private Sub UpdateValueLabels(x As Double)
@@ -266,12 +265,10 @@ Partial Public Class MainForm
 
             ' Aggiorna il label del tempo con protezione
             Dim timestampStr As String = row("timestamp").ToString()
-            Dim localTimestampStr As String = timestampStr
-            Dim localParsedDate As DateTime = DateTime.MinValue
+            Dim parsedTimestamp As DateTime = DateTime.MinValue
 
             ' An unparsable timestamp shows "-" instead of a time.
-            If DateTime.TryParse(localTimestampStr, localParsedDate) Then
-                Dim parsedTimestamp As DateTime = DateTime.Parse(timestampStr)
+            If DateTime.TryParse(timestampStr, parsedTimestamp) Then
                 If lblMouseTime IsNot Nothing Then
                     lblMouseTime.Text = parsedTimestamp.ToString("dd/MM/yyyy HH:mm:ss")
                 End If
@@ -415,8 +412,7 @@ Partial Public Class MainForm
             If currentViewData IsNot Nothing AndAlso currentViewData.Rows.Count > 0 Then
                 Dim timestampList As New List(Of DateTime)()
                 For Each row As DataRow In currentViewData.Rows
-                    Dim dt As DateTime = DateTime.Parse(row("timestamp").ToString())
-                    timestampList.Add(dt)
+                    timestampList.Add(DateTime.Parse(row("timestamp").ToString()))
                 Next
                 UpdateXTicks(timestampList)
                 UpdateGraphTitle(timestampList)

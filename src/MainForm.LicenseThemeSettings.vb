@@ -510,10 +510,10 @@ Partial Public Class MainForm
                 Try
                     ' Line width has a floor of 1.5. For example, a saved 1.0 is shown as 1.5,
                     ' while a saved 2.0 is kept.
-                    If config.LineWidth >= CDec(1.5) Then
+                    If config.LineWidth >= 1.5D Then
                         spinLineWidth.Value = config.LineWidth
                     Else
-                        spinLineWidth.Value = CDec(1.5)
+                        spinLineWidth.Value = 1.5D
                     End If
                 Catch ex As Exception
                     ' Gestisce eventuali errori
@@ -545,17 +545,15 @@ Partial Public Class MainForm
                     ' If the saved value is outside the spinner's Minimum/Maximum range, setting
                     ' Value throws. Control then jumps to the Catch, and the reference date below
                     ' is not restored.
-                    spinTimeValue.Value = CDec(config.LastView.TimeValue)
+                    spinTimeValue.Value = config.LastView.TimeValue
                     If Not String.IsNullOrEmpty(config.LastView.TimeRef) Then
-                        Dim refStr = config.LastView.TimeRef
                         Dim refDate As DateTime = DateTime.MinValue
-                        ' TryParse is used first so that a malformed date is skipped instead of
-                        ' throwing. The second Parse uses the same current culture, so it succeeds
-                        ' on the same string.
-                        If DateTime.TryParse(refStr, refDate) Then
+                        ' TryParse is used so that a malformed date is skipped instead of
+                        ' throwing.
+                        If DateTime.TryParse(config.LastView.TimeRef, refDate) Then
                             ' Data valida
                             If timeWindow IsNot Nothing Then
-                                timeWindow.ReferenceDate = DateTime.Parse(config.LastView.TimeRef)
+                                timeWindow.ReferenceDate = refDate
                             End If
                         End If
 

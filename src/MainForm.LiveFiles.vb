@@ -1,11 +1,9 @@
-Imports ScadaViewer.Controls
 Imports ScadaViewer.Classes
 Imports System.Drawing.Printing
 Imports System.IO.Ports
 Imports System.ComponentModel
 Imports Microsoft.Data.Sqlite
 Imports System.Linq
-Imports System.Text.Json
 Imports System.Net.Http.Headers
 Imports System.IO
 Imports PdfSharp

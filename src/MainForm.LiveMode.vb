@@ -1,11 +1,9 @@
 Imports System.IO
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement.TextBox
 Imports Microsoft.Data.Sqlite
 Imports PdfSharp.Drawing
 Imports PdfSharp.Fonts
 Imports PdfSharp.Pdf
 Imports ScadaViewer.Classes
-Imports ScadaViewer.DatabaseManagerForm
 
 Partial Public Class MainForm
 

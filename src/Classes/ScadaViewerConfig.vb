@@ -1,7 +1,6 @@
 Imports Microsoft.Data.Sqlite
 Imports System.Windows.Forms.Design
 Imports System.Threading
-Imports System.ComponentModel.DataAnnotations
 Imports System.Runtime.CompilerServices
 
 #Disable Warning BC42105 ' Return values ignored

@@ -12,21 +12,6 @@ Imports System.ComponentModel
 Imports ScadaViewer.Classes
 
 Partial Public Class MainForm
-    Inherits System.Windows.Forms.Form
-
-    ' Database manager
-
-    ' View data
-
-    ' Cache for performance optimization
-
-    ' Performance constants
-
-    ' Variabili per mantenere le impostazioni iniziali del grafico
-
-    ' Variabili per gestire il tema
-
-    ' Controlli
 
 #Region "Cache Preload Background Worker"
 
@@ -39,18 +24,14 @@ Partial Public Class MainForm
             Return
         End If
 
-        ' #region agent log
         Dim logData = New Dictionary(Of String, Object)
         logData("selectedCabina") = If(String.IsNullOrEmpty(selectedCabina), "NULL", selectedCabina)
         logData("cachePreloadWorkerIsNothing") = (cachePreloadWorker Is Nothing)
         DebugLogger.WriteLog("MainForm.vb:835", "StartCachePreload: checking cachePreloadWorker", logData, "debug-session", "run1", "A")
-        ' #endregion
 
         ' Se il worker è Nothing (inizializzazione fallita), esci immediatamente
         If cachePreloadWorker Is Nothing Then
-            ' #region agent log
             DebugLogger.WriteLog("MainForm.vb:846", "StartCachePreload: cachePreloadWorker is Nothing - returning early", Nothing, "debug-session", "run1", "A")
-            ' #endregion
             Return
         End If
 
@@ -180,12 +161,10 @@ Partial Public Class MainForm
             ' Verifica cache thread-safe
             Dim alreadyInCache = False
 
-            ' #region agent log
             Dim logData = New Dictionary(Of String, Object)
             logData("cacheKey") = If(String.IsNullOrEmpty(cacheKey), "NULL", cacheKey)
             logData("invokeRequired") = Me.InvokeRequired
             DebugLogger.WriteLog("MainForm.vb:969", "PreloadDataRange: checking cache", logData, "debug-session", "run1", "B")
-            ' #endregion
 
             If Me.InvokeRequired Then
                 alreadyInCache = CBool(Me.Invoke(CType(Function(key As String) dataCache.ContainsKey(key), Func(Of String, Boolean)), cacheKey))
@@ -221,13 +200,11 @@ Partial Public Class MainForm
     ''' Aggiunge un DataTable alla cache con gestione LRU
     ''' </summary>
     Private Sub AddToCache(cacheKey As String, data As DataTable)
-        ' #region agent log
         Dim entryLogData = New Dictionary(Of String, Object)
         entryLogData("cacheKey") = If(String.IsNullOrEmpty(cacheKey), "NULL", cacheKey)
         entryLogData("dataRowsCount") = If(data Is Nothing, 0, data.Rows.Count)
         entryLogData("currentCacheSize") = dataCache.Count
         DebugLogger.WriteLog("MainForm.vb:1010", "AddToCache: entry", entryLogData, "debug-session", "run1", "B")
-        ' #endregion
 
         ' Gestisci limite cache
         If dataCache.Count >= MAX_CACHE_SIZE AndAlso cacheAccessOrder.Count > 0 Then
@@ -241,12 +218,10 @@ Partial Public Class MainForm
         dataCache(cacheKey) = data
         cacheAccessOrder.Add(cacheKey)
 
-        ' #region agent log
         Dim exitLogData = New Dictionary(Of String, Object)
         exitLogData("cacheKey") = If(String.IsNullOrEmpty(cacheKey), "NULL", cacheKey)
         exitLogData("newCacheSize") = dataCache.Count
         DebugLogger.WriteLog("MainForm.vb:1032", "AddToCache: exit", exitLogData, "debug-session", "run1", "B")
-        ' #endregion
     End Sub
 
     ''' <summary>
@@ -343,12 +318,10 @@ Partial Public Class MainForm
 
         ' Verifica che ci siano almeno 2 record per generare la curva
         If currentViewData.Rows.Count < 2 Then
-            ' #region agent log
             Dim logData = New Dictionary(Of String, Object)
             logData("rowsCount") = currentViewData.Rows.Count
             logData("selectedCabina") = If(String.IsNullOrEmpty(selectedCabina), "NULL", selectedCabina)
             DebugLogger.WriteLog("MainForm.vb:1099", "UpdatePlot: insufficient data", logData, "debug-session", "run1", "F")
-            ' #endregion
 
             customGraph.Invalidate()
             UpdateStatus($"Dati insufficienti: solo {currentViewData.Rows.Count} record disponibile. Sono necessari almeno 2 record per generare il grafico.")

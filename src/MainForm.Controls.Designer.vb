@@ -1,5 +1,4 @@
 Partial Class MainForm
-    Inherits System.Windows.Forms.Form
 
     Friend WithEvents customGraph As CustomGraphControl
     Friend WithEvents panelRight As Panel

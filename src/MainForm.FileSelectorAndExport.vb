@@ -11,7 +11,6 @@ Imports PdfSharp.Fonts
 Imports PdfSharp.Pdf
 
 Partial Public Class MainForm
-    Inherits System.Windows.Forms.Form
 
     ' ==============================================
     ' ===== METODI FILE SELECTOR DROPDOWN =====

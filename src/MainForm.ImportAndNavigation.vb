@@ -6,7 +6,6 @@ Imports System.Globalization
 Imports ScadaViewer.Classes
 
 Partial Public Class MainForm
-    Inherits System.Windows.Forms.Form
 
     Private Sub ApplyLocalization()
         ' Titolo form

@@ -6,9 +6,6 @@ Imports System.IO
 Imports System.Text
 
 Partial Public Class MainForm
-    Inherits System.Windows.Forms.Form
-
-    ' ===== EVENT HANDLERS RIMANENTI =====
 
     Private Sub RadioLightMode_CheckedChanged(sender As Object, e As EventArgs)
         ' The handler does nothing until the graph exists, so no theme is applied or saved before

@@ -14,12 +14,6 @@ Imports Newtonsoft.Json.Linq
 
 
 Partial Public Class MainForm
-    Inherits System.Windows.Forms.Form
-
-
-    ' Variabili per modalità live
-
-    'Richiesto da Progettazione Windows Form
 
     ''' <summary>
     ''' Ordering is by full path, so Prev/Next and the file combo step through files in that order.

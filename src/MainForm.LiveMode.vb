@@ -95,14 +95,12 @@ Partial Public Class MainForm
         ' Stop demo license timer if active
         StopDemoLicenseTimer()
 
-        ' #region agent log
         Dim logEntry As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
         ' Worker state is logged before the cancel request, so the entry shows whether it was
         ' still running at close.
         logEntry("cachePreloadWorkerIsNothing") = (cachePreloadWorker Is Nothing)
         logEntry("isBusy") = (cachePreloadWorker IsNot Nothing AndAlso cachePreloadWorker.IsBusy)
         DebugLogger.WriteLog("MainForm.vb:2551", "FormClosing: disposing cachePreloadWorker", logEntry, "debug-session", "run1", "C")
-        ' #endregion
 
         ' IMPORTANTE: Rimuoviamo anche qualsiasi riferimento alla cachePreloadWorker
         If cachePreloadWorker IsNot Nothing Then
@@ -112,9 +110,7 @@ Partial Public Class MainForm
                 cachePreloadWorker.CancelAsync()
             End If
 
-            ' #region agent log
             DebugLogger.WriteLog("MainForm.vb:2568", "FormClosing: disposing cachePreloadWorker (after cancel)", Nothing, "debug-session", "run1", "C")
-            ' #endregion
 
             cachePreloadWorker.Dispose()
             ' The field is cleared so later Is Nothing checks see no worker.
@@ -286,7 +282,6 @@ Partial Public Class MainForm
     ' Dynamic labels for data source groups
     Private archiveLabelDatabase As String = "Archivio Prima Versione"
     Private archiveLabelLive As String = "Modalità Live"
-    ' Parametro di avvio per selezione cabina (modalità Live)
 
     ' Supporto pan
     Private isPanning As Boolean = False

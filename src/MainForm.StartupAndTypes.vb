@@ -1,9 +1,6 @@
 Imports ScadaViewer.Classes
 
 Partial Public Class MainForm
-    Inherits Form
-
-    ' ===== Variabili di stato =====
 
     Private Class LiveFileInfo
         Public Property FilePath As String
@@ -61,7 +58,7 @@ Partial Public Class MainForm
 
 End Class
 
-#Region "Selezione Import da Riga di Comando"
+#Region "Argomenti e risultato dell'importazione"
 
     Public Class ImportWorkerArgs
         Public Property IsFolder As Boolean

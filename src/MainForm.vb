@@ -29,17 +29,10 @@ Partial Public Class MainForm
     ' Gestione memoria - limite giorni in cache
     Private Const MAX_CACHE_DAYS As Integer = 10 ' Massimo 10 giorni in cache
 
-    ' Variabili per tracciare gli assi iniziali
-
-    ' Variabile di controllo per evitare cicli
-
     Private importProgressForm As ImportProgressForm
 
     ' Variabili per la gestione della licenza
     Private demoLicenseTimer As Timer
-
-
-    ' Variabile per gestire il tema corrente
 
 
     ' Variabili per la modalità live

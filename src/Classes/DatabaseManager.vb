@@ -158,11 +158,9 @@ Public Class DatabaseManager
         ' An empty batch returns before any connection is opened, so no settings are changed.
         If dataRows.Count = 0 Then Return (0, 0)
 
-        ' #region agent log
         DebugLogger.WriteLog("DatabaseManager.vb:133", "InsertDataBatch: entry", New Dictionary(Of String, Object) From {
             {"batchSize", dataRows.Count}
         }, "debug-session", "run1", "A")
-        ' #endregion agent log
 
         Dim firstInsertedId As Long = 0
         Dim lastInsertedId As Long = 0
@@ -186,11 +184,9 @@ Public Class DatabaseManager
                 ' Index doesn't exist or check failed
             End Try
             
-            ' #region agent log
             DebugLogger.WriteLog("DatabaseManager.vb:148", "InsertDataBatch: checking unique index", New Dictionary(Of String, Object) From {
                 {"uniqueIndexExists", uniqueIndexExists}
             }, "debug-session", "run1", "G")
-            ' #endregion agent log
 
             ' Optimize SQLite settings for bulk insert
             Dim optimizeSql As String = "PRAGMA synchronous = OFF; PRAGMA journal_mode = MEMORY;"
@@ -245,7 +241,6 @@ Public Class DatabaseManager
                                 ' row with a NULL timestamp is therefore counted as ignored too.
                                 Dim rowsAffected As Integer = command.ExecuteNonQuery()
                                 
-                                ' #region agent log
                                 DebugLogger.WriteLog("DatabaseManager.vb:179", "InsertDataBatch: row processed", New Dictionary(Of String, Object) From {
                                     {"rowIndex", rowIndex},
                                     {"rowsAffected", rowsAffected},
@@ -253,7 +248,6 @@ Public Class DatabaseManager
                                     {"cabina", If(cabinaValue IsNot DBNull.Value, cabinaValue.ToString(), "NULL")},
                                     {"cabinaIsNull", cabinaValue Is DBNull.Value}
                                 }, "debug-session", "run1", "H")
-                                ' #endregion agent log
                                 
                                 If rowsAffected > 0 Then
                                     ' Record was actually inserted (not ignored due to duplicate)
@@ -266,14 +260,12 @@ Public Class DatabaseManager
                                         ' rows this batch inserted.
                                         Dim insertedId As Long = CLng(idCommand.ExecuteScalar())
                                         
-                                        ' #region agent log
                                         DebugLogger.WriteLog("DatabaseManager.vb:192", "InsertDataBatch: record inserted", New Dictionary(Of String, Object) From {
                                             {"insertedId", insertedId},
                                             {"rowsAffected", rowsAffected},
                                             {"timestamp", If(rowDict.ContainsKey("timestamp"), rowDict("timestamp").ToString(), "NULL")},
                                             {"cabina", If(rowDict.ContainsKey("cabina"), rowDict("cabina").ToString(), "NULL")}
                                         }, "debug-session", "run1", "A")
-                                        ' #endregion agent log
                                         
                                         If firstInsertedId = 0 Then
                                             ' Zero marks "not set yet", since AUTOINCREMENT ids
@@ -287,14 +279,12 @@ Public Class DatabaseManager
                                     ignoredCount += 1
                                 End If
                             Catch insertEx As Exception
-                                ' #region agent log
                                 DebugLogger.WriteLog("DatabaseManager.vb:179", "InsertDataBatch: row insert error", New Dictionary(Of String, Object) From {
                                     {"rowIndex", rowIndex},
                                     {"error", insertEx.Message},
                                     {"timestamp", If(timestampValue IsNot DBNull.Value, timestampValue.ToString(), "NULL")},
                                     {"cabina", If(cabinaValue IsNot DBNull.Value, cabinaValue.ToString(), "NULL")}
                                 }, "debug-session", "run1", "I")
-                                ' #endregion agent log
                             End Try
                         Next
                     End Using
@@ -309,7 +299,6 @@ Public Class DatabaseManager
             ' Re-enable indexes if they were disabled
             RecreateIndexes(connection)
 
-            ' #region agent log
             DebugLogger.WriteLog("DatabaseManager.vb:221", "InsertDataBatch: before UpdateIndexTable", New Dictionary(Of String, Object) From {
                 {"firstInsertedId", firstInsertedId},
                 {"lastInsertedId", lastInsertedId},
@@ -317,7 +306,6 @@ Public Class DatabaseManager
                 {"ignoredCount", ignoredCount},
                 {"willUpdateIndex", firstInsertedId > 0 AndAlso lastInsertedId > 0}
             }, "debug-session", "run1", "A")
-            ' #endregion agent log
 
             ' Update index table incrementally after bulk insert
             If firstInsertedId > 0 AndAlso lastInsertedId > 0 Then
@@ -329,20 +317,16 @@ Public Class DatabaseManager
                     ' index.
                     UpdateIndexTable(connection, firstInsertedId, lastInsertedId)
                     
-                    ' #region agent log
                     DebugLogger.WriteLog("DatabaseManager.vb:233", "InsertDataBatch: UpdateIndexTable completed", New Dictionary(Of String, Object) From {
                         {"startId", firstInsertedId},
                         {"endId", lastInsertedId}
                     }, "debug-session", "run1", "A")
-                    ' #endregion agent log
                 Catch ex As Exception
-                    ' #region agent log
                     DebugLogger.WriteLog("DatabaseManager.vb:245", "InsertDataBatch: UpdateIndexTable failed", New Dictionary(Of String, Object) From {
                         {"error", ex.Message},
                         {"startId", firstInsertedId},
                         {"endId", lastInsertedId}
                     }, "debug-session", "run1", "E")
-                    ' #endregion agent log
                 End Try
             End If
 
@@ -353,7 +337,6 @@ Public Class DatabaseManager
             End Using
         End Using
         
-        ' #region agent log
         DebugLogger.WriteLog("DatabaseManager.vb:264", "InsertDataBatch: exit", New Dictionary(Of String, Object) From {
             {"insertedCount", insertedCount},
             {"ignoredCount", ignoredCount},
@@ -361,7 +344,6 @@ Public Class DatabaseManager
             {"totalProcessed", insertedCount + ignoredCount},
             {"discrepancy", dataRows.Count - (insertedCount + ignoredCount)}
         }, "debug-session", "run1", "A")
-        ' #endregion agent log
 
         Return (insertedCount, ignoredCount)
     End Function
@@ -395,13 +377,11 @@ Public Class DatabaseManager
     ''' Aggiorna incrementalmente la tabella indice_date_cabine per i nuovi record inseriti.
     ''' </summary>
     Private Sub UpdateIndexTable(connection As SqliteConnection, startId As Long, endId As Long)
-        ' #region agent log
         DebugLogger.WriteLog("DatabaseManager.vb:295", "UpdateIndexTable: entry", New Dictionary(Of String, Object) From {
             {"startId", startId},
             {"endId", endId},
             {"rangeSize", endId - startId + 1}
         }, "debug-session", "run1", "B")
-        ' #endregion agent log
         
         ' Strategy: INSERT OR REPLACE for new combinations (data, cabina)
         ' First, insert/replace for all combinations in the range
@@ -426,11 +406,9 @@ Public Class DatabaseManager
             command.Parameters.AddWithValue("@endId", endId)
             Dim rowsAffected = command.ExecuteNonQuery()
             
-            ' #region agent log
             DebugLogger.WriteLog("DatabaseManager.vb:320", "UpdateIndexTable: INSERT OR REPLACE completed", New Dictionary(Of String, Object) From {
                 {"rowsAffected", rowsAffected}
             }, "debug-session", "run1", "B")
-            ' #endregion agent log
         End Using
 
         ' Then, extend max_id for existing combinations if we added newer records
@@ -566,13 +544,11 @@ Public Class DatabaseManager
                 command.ExecuteNonQuery()
             End Using
 
-            ' #region agent log
             DebugLogger.WriteLog("DatabaseManager.vb:445", "LoadData: entry", New Dictionary(Of String, Object) From {
                 {"cabina", If(String.IsNullOrEmpty(cabina), "NULL", cabina)},
                 {"startDate", If(startDate.HasValue, startDate.Value.ToString("yyyy-MM-dd"), "NULL")},
                 {"endDate", If(endDate.HasValue, endDate.Value.ToString("yyyy-MM-dd"), "NULL")}
             }, "debug-session", "run1", "D")
-            ' #endregion agent log
 
             ' If filtering by cabina and date range, try using index table
             If Not String.IsNullOrEmpty(cabina) AndAlso startDate.HasValue AndAlso endDate.HasValue Then
@@ -602,13 +578,11 @@ Public Class DatabaseManager
                                 maxId = CLng(reader("max_id"))
                                 useIndex = True
                                 
-                                ' #region agent log
                                 DebugLogger.WriteLog("DatabaseManager.vb:477", "LoadData: index used", New Dictionary(Of String, Object) From {
                                     {"minId", minId},
                                     {"maxId", maxId},
                                     {"daysDiff", daysDiff}
                                 }, "debug-session", "run1", "D")
-                                ' #endregion agent log
                             End If
                         End Using
                     End Using
@@ -678,12 +652,10 @@ Public Class DatabaseManager
             End Using
         End Using
 
-        ' #region agent log
         DebugLogger.WriteLog("DatabaseManager.vb:542", "LoadData: exit", New Dictionary(Of String, Object) From {
             {"rowsCount", dataTable.Rows.Count},
             {"useIndex", useIndex}
         }, "debug-session", "run1", "D")
-        ' #endregion agent log
 
         Return dataTable
     End Function
@@ -724,11 +696,9 @@ Public Class DatabaseManager
     Public Function GetDistinctDates(cabina As String) As List(Of Date)
         Dim dates As New List(Of Date)
 
-        ' #region agent log
         DebugLogger.WriteLog("DatabaseManager.vb:579", "GetDistinctDates: entry", New Dictionary(Of String, Object) From {
             {"cabina", If(String.IsNullOrEmpty(cabina), "NULL", cabina)}
         }, "debug-session", "run1", "C")
-        ' #endregion agent log
 
         ' Try to use indice_date_cabine first
         Dim useIndex As Boolean = True
@@ -783,11 +753,9 @@ Public Class DatabaseManager
                 ' it also counts rows with NULL cabina, which the index table leaves out.
                 useIndex = False
                 
-                ' #region agent log
                 DebugLogger.WriteLog("DatabaseManager.vb:634", "GetDistinctDates: using fallback query", New Dictionary(Of String, Object) From {
                     {"cabina", If(String.IsNullOrEmpty(cabina), "NULL", cabina)}
                 }, "debug-session", "run1", "C")
-                ' #endregion agent log
                 
                 ' Fallback: query dati_scada with GROUP BY (slower but works)
                 Dim sql As String = "
@@ -826,12 +794,10 @@ Public Class DatabaseManager
             End If
         End Using
 
-        ' #region agent log
         DebugLogger.WriteLog("DatabaseManager.vb:676", "GetDistinctDates: exit", New Dictionary(Of String, Object) From {
             {"datesCount", dates.Count},
             {"usedIndex", useIndex}
         }, "debug-session", "run1", "C")
-        ' #endregion agent log
 
         Return dates
     End Function

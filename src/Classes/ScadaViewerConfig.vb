@@ -22,7 +22,7 @@ Namespace Classes
         Public Property DarkMode As Boolean = False
         Public Property LiveModeSettings As New LiveModeSettings()
         Public Property DemoModeUsed As Boolean = False
-        ' NUOVO: Preferenza lingua
+        ' Preferenza lingua
         Public Property Language As String = "it"
         Public Property PrintOutputMode As String = "PDF"
 

@@ -2,12 +2,12 @@ Imports System.Diagnostics
 Imports System.IO
 
 ''' <summary>
-''' رقم النسخة ووقت البناء
+''' Numero di versione e data di compilazione
 ''' </summary>
 Public Module VersionInfo
 
     ''' <summary>
-    ''' رقم نسخة البرنامج
+    ''' Numero di versione del programma
     ''' </summary>
     Public ReadOnly Property ApplicationVersion As String
         Get
@@ -16,7 +16,7 @@ Public Module VersionInfo
     End Property
 
     ''' <summary>
-    ''' تاريخ ووقت البناء أو آخر تعديل للملف التنفيذي
+    ''' Data e ora di compilazione, o dell'ultima modifica dell'eseguibile
     ''' </summary>
     Public ReadOnly Property BuildDateTime As Date
         Get
@@ -39,7 +39,7 @@ Public Module VersionInfo
     End Property
 
     ''' <summary>
-    ''' نص التاريخ والوقت للعرض
+    ''' Data e ora di compilazione come testo da mostrare
     ''' </summary>
     Public ReadOnly Property BuildDateTimeFormatted As String
         Get
@@ -49,7 +49,7 @@ Public Module VersionInfo
     End Property
 
     ''' <summary>
-    ''' نص كامل: رقم النسخة + وقت البناء
+    ''' Testo completo: numero di versione + data di compilazione
     ''' </summary>
     Public ReadOnly Property FullVersionDisplay As String
         Get

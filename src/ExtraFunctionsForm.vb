@@ -9,8 +9,8 @@ Public Class ExtraFunctionsForm
     Public Property ConfigManager As ConfigManager
     Public Property LiveFolderPath As String = ""
     Public Property PrintOutputMode As String = "PDF"
-    Public Property ArchiveLabelDatabase As String = "Archivio Prima Versione"
-    Public Property ArchiveLabelLive As String = "Modalità Live"
+    Public Property ArchiveLabelDatabase As String = ScadaViewerConfig.DefaultArchiveLabelDatabase
+    Public Property ArchiveLabelLive As String = ScadaViewerConfig.DefaultArchiveLabelLive
     ' The logger state when the dialog opened, restored by Cancel.
     Private ReadOnly logsEnabledAtOpen As Boolean = DebugLogger.Enabled
 
@@ -118,8 +118,8 @@ Public Class ExtraFunctionsForm
             ' An empty value falls back to "PDF". The labels below also fall back when the value
             ' is only whitespace.
             PrintOutputMode = If(String.IsNullOrEmpty(config.PrintOutputMode), "PDF", config.PrintOutputMode)
-            ArchiveLabelDatabase = If(String.IsNullOrWhiteSpace(config.ArchiveLabelDatabase), "Archivio Prima Versione", config.ArchiveLabelDatabase)
-            ArchiveLabelLive = If(String.IsNullOrWhiteSpace(config.ArchiveLabelLive), "Modalità Live", config.ArchiveLabelLive)
+            ArchiveLabelDatabase = If(String.IsNullOrWhiteSpace(config.ArchiveLabelDatabase), ScadaViewerConfig.DefaultArchiveLabelDatabase, config.ArchiveLabelDatabase)
+            ArchiveLabelLive = If(String.IsNullOrWhiteSpace(config.ArchiveLabelLive), ScadaViewerConfig.DefaultArchiveLabelLive, config.ArchiveLabelLive)
         End If
 
         ' Imposta le impostazioni sui controlli
@@ -250,8 +250,8 @@ Public Class ExtraFunctionsForm
             PrintOutputMode = config.PrintOutputMode
 
             ' Labels are stored trimmed. A blank entry is replaced by the default text.
-            config.ArchiveLabelDatabase = If(String.IsNullOrWhiteSpace(txtArchiveLabelDatabase.Text), "Archivio Prima Versione", txtArchiveLabelDatabase.Text.Trim())
-            config.ArchiveLabelLive = If(String.IsNullOrWhiteSpace(txtArchiveLabelLive.Text), "Modalità Live", txtArchiveLabelLive.Text.Trim())
+            config.ArchiveLabelDatabase = If(String.IsNullOrWhiteSpace(txtArchiveLabelDatabase.Text), ScadaViewerConfig.DefaultArchiveLabelDatabase, txtArchiveLabelDatabase.Text.Trim())
+            config.ArchiveLabelLive = If(String.IsNullOrWhiteSpace(txtArchiveLabelLive.Text), ScadaViewerConfig.DefaultArchiveLabelLive, txtArchiveLabelLive.Text.Trim())
             ArchiveLabelDatabase = config.ArchiveLabelDatabase
             ArchiveLabelLive = config.ArchiveLabelLive
 

@@ -54,8 +54,8 @@ Partial Public Class MainForm
 
         ' Blank config values fall back to built-in labels. A missing config leaves the current
         ' labels unchanged.
-        Me.archiveLabelDatabase = If(String.IsNullOrWhiteSpace(config.ArchiveLabelDatabase), "Archivio Prima Versione", config.ArchiveLabelDatabase)
-        Me.archiveLabelLive = If(String.IsNullOrWhiteSpace(config.ArchiveLabelLive), "Modalità Live", config.ArchiveLabelLive)
+        Me.archiveLabelDatabase = If(String.IsNullOrWhiteSpace(config.ArchiveLabelDatabase), ScadaViewerConfig.DefaultArchiveLabelDatabase, config.ArchiveLabelDatabase)
+        Me.archiveLabelLive = If(String.IsNullOrWhiteSpace(config.ArchiveLabelLive), ScadaViewerConfig.DefaultArchiveLabelLive, config.ArchiveLabelLive)
     End Sub
 
     Private Sub UpdateArchiveVersionLabel()

@@ -280,8 +280,8 @@ Partial Public Class MainForm
     Private suppressLiveSelectorEvents As Boolean = False
     Private currentLiveFilePath As String = ""
     ' Dynamic labels for data source groups
-    Private archiveLabelDatabase As String = "Archivio Prima Versione"
-    Private archiveLabelLive As String = "Modalità Live"
+    Private archiveLabelDatabase As String = ScadaViewerConfig.DefaultArchiveLabelDatabase
+    Private archiveLabelLive As String = ScadaViewerConfig.DefaultArchiveLabelLive
 
     ' Supporto pan
     Private isPanning As Boolean = False
